@@ -212,6 +212,8 @@ Public Class Form1
         Dim viewMenu As New ToolStripMenuItem("View")
         Dim speedControlItem As New ToolStripMenuItem("Set Refresh Rate (Turbo / 50ms)...", Nothing, AddressOf OnMenuSetRefreshRateClick)
         viewMenu.DropDownItems.Add(speedControlItem)
+        Dim registersItem As New ToolStripMenuItem("CPU Registers...", Nothing, AddressOf OnMenuCpuRegistersClick)
+        viewMenu.DropDownItems.Add(registersItem)
 
         ' Help Menu
         Dim helpMenu As New ToolStripMenuItem("Help")
@@ -271,6 +273,11 @@ Public Class Form1
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Warning)
         End If
+    End Sub
+
+    Private Sub OnMenuCpuRegistersClick(sender As Object, e As EventArgs)
+        Dim registersForm As New CpuRegistersForm(psxMem)
+        registersForm.Show(Me)
     End Sub
 
     ''' <summary>
