@@ -993,8 +993,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Paints bytes yellow and records them in highlightedOffsets, so later repaints by edits, the
-    ''' tick and unfreeze keep them yellow. The end offset comes from the character just after the
-    ''' selection.
+    ''' tick and unfreeze keep them yellow. The end offset comes from the last selected character.
     ''' </summary>
     Private Sub OnContextMenuHighlightYellowClick(sender As Object, e As EventArgs)
         Dim selStart As Integer = RichTextBoxHex.SelectionStart
@@ -1004,7 +1003,7 @@ Public Class Form1
         If selLen <= 0 Then selLen = 2
 
         Dim startOffset As Integer = GetMemoryOffsetFromCharIndex(selStart)
-        Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen)
+        Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen - 1)
 
         If startOffset < 0 Then Exit Sub
         If endOffset < startOffset Then endOffset = startOffset
@@ -1577,7 +1576,7 @@ Public Class Form1
         If selLen <= 0 Then selLen = 2
 
         Dim startOffset As Integer = GetMemoryOffsetFromCharIndex(selStart)
-        Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen)
+        Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen - 1)
 
         If startOffset < 0 Then
             MessageBox.Show("Please select or click a valid hex byte in the grid to freeze!", "Selection Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)

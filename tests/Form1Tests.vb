@@ -100,7 +100,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub RefreshListsTheEmulatorFirst()
-        w.Run(Sub() w.Form.ButtonRefreshProcs.PerformClick())
+        w.Run(Sub() w.Press(w.Form.ButtonRefreshProcs))
         Assert.Equal("psxfin.exe", w.Run(Function() w.Form.ComboBoxProcesses.Items(0).ToString()))
     End Sub
 
@@ -177,7 +177,7 @@ Public Class Form1Tests
         w.Run(Sub()
                   w.Form.RadioButton2.Checked = True
                   w.Form.TextBoxSearchValue.Text = "0x2468"
-                  w.Form.ButtonFirstScan.PerformClick()
+                  w.Press(w.Form.ButtonFirstScan)
                   w.Form.ListBoxSearchResults.SelectedIndex = 2
               End Sub)
         w.Answer(Sub() w.ContextItem("searchContextMenu", "Add Selection").PerformClick(), AttachedWindow.Ok)
@@ -317,13 +317,13 @@ Public Class Form1Tests
         w.Run(Sub()
                   w.Form.RadioButton4.Checked = True
                   w.Form.TextBoxSearchValue.Text = "0x13572468"
-                  w.Form.ButtonFirstScan.PerformClick()
+                  w.Press(w.Form.ButtonFirstScan)
               End Sub)
         Assert.Equal("RAM Scan Found: 1 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
         Assert.Equal("324478056", w.Run(Function() w.Form.TextBoxSearchValue.Text))
         Assert.Matches("^80007000 +13572468 +324478056", ResultRows()(2))
 
-        w.Run(Sub() w.Form.ButtonNextScan.PerformClick())
+        w.Run(Sub() w.Press(w.Form.ButtonNextScan))
         Assert.Equal("Filtered (Exact): 1 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
         w.Run(Sub() w.Form.RadioButton1.Checked = True)
         Assert.Matches("^80007000 +68 +104", ResultRows()(2))
@@ -338,17 +338,17 @@ Public Class Form1Tests
         w.Run(Sub()
                   w.Form.RadioButton4.Checked = True
                   w.Form.TextBoxSearchValue.Text = ""
-                  w.Form.ButtonFirstScan.PerformClick()
+                  w.Press(w.Form.ButtonFirstScan)
               End Sub)
         Assert.Equal("Snapshot Created: 2097152 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
-        w.Run(Sub() w.Form.ButtonUnknownValue.PerformClick())
+        w.Run(Sub() w.Press(w.Form.ButtonUnknownValue))
         Thread.Sleep(300)
-        w.Run(Sub() w.Form.ButtonGreaterThan.PerformClick())
+        w.Run(Sub() w.Press(w.Form.ButtonGreaterThan))
         Assert.Contains(Searcher().MatchingResults, Function(m) m.Offset = &H40)
         Assert.DoesNotContain(Searcher().MatchingResults, Function(m) m.Offset = &H7000)
         Assert.StartsWith("Filtered (Greater): ", w.Run(Function() w.Form.LabelSearchCount.Text))
         Thread.Sleep(300)
-        w.Run(Sub() w.Form.ButtonLessThan.PerformClick())
+        w.Run(Sub() w.Press(w.Form.ButtonLessThan))
         Assert.DoesNotContain(Searcher().MatchingResults, Function(m) m.Offset = &H40)
         Assert.StartsWith("Filtered (Less/Equal): ", w.Run(Function() w.Form.LabelSearchCount.Text))
     End Sub
@@ -358,7 +358,7 @@ Public Class Form1Tests
         w.Run(Sub()
                   w.Form.RadioButton4.Checked = True
                   w.Form.TextBoxSearchValue.Text = "324478056"
-                  w.Form.ButtonFirstScan.PerformClick()
+                  w.Press(w.Form.ButtonFirstScan)
                   w.Form.ListBoxSearchResults.SelectedIndex = 2
                   w.Handler("ListBoxSearchResults_DoubleClick")(EventArgs.Empty)
               End Sub)
@@ -382,7 +382,7 @@ Public Class Form1Tests
 
     Private Shared Function ChooseFile(path As String, buttonText As String) As Action(Of Form)
         Return Sub(f)
-                   AttachedWindow.AllControls(f).OfType(Of ComboBox)().First(Function(c) c.Name = "fileNameComboBox").Text = path
+                   AttachedWindow.AllControls(f).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
                    AttachedWindow.Click(f, buttonText)
                End Sub
     End Function
@@ -418,7 +418,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub FileExitEndsTheProgram()
-        w.Form.BeginInvoke(New Action(Sub() w.MenuItem("File", "Exit").PerformClick()))
+        w.Run(Sub() w.MenuItem("File", "Exit").PerformClick())
         Assert.True(w.UiThread.Join(30000))
         Assert.False(w.Form.Visible)
     End Sub

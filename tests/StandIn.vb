@@ -58,6 +58,7 @@ Public Class AttachedWindow
         UiThread = New Thread(Sub()
                                   Form = New PsxfinMemoryViewer.Form1()
                                   Form.Show()
+                                  Form.Hide()
                                   shown.Set()
                                   Application.Run()
                               End Sub)
@@ -65,10 +66,11 @@ Public Class AttachedWindow
         UiThread.IsBackground = True
         UiThread.Start()
         shown.Wait()
-        Run(Sub()
-                Form.ComboBoxProcesses.SelectedItem = "psxfin.exe"
-                Form.ButtonAttach.PerformClick()
-            End Sub)
+        Dim captions = AnswerWithin(1200, Sub()
+                                              Form.ComboBoxProcesses.SelectedItem = "psxfin.exe"
+                                              Press(Form.ButtonAttach)
+                                          End Sub)
+        If captions.Count > 0 Then Throw New InvalidOperationException("Attach showed " & String.Join(", ", captions))
     End Sub
 
     Public Sub Run(action As Action)
@@ -100,6 +102,14 @@ Public Class AttachedWindow
         Return Sub(e) method.Invoke(Form, New Object() {Form, e})
     End Function
 
+    ''' <summary>
+    ''' Buttons of a hidden form ignore PerformClick, so this calls the Click handler that Form1
+    ''' joins to the button.
+    ''' </summary>
+    Public Sub Press(button As Button)
+        Handler(button.Name & "_Click")(EventArgs.Empty)
+    End Sub
+
     Public Function Field(Of T)(name As String) As T
         Return CType(GetType(PsxfinMemoryViewer.Form1).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Form), T)
     End Function
@@ -130,12 +140,16 @@ Public Class AttachedWindow
     ''' the next reply; one left over is closed. Gives the dialogs' captions in the order seen.
     ''' </summary>
     Public Function Answer(action As Action, ParamArray replies As Action(Of Form)()) As List(Of String)
+        Return AnswerWithin(120, action, replies)
+    End Function
+
+    Public Function AnswerWithin(seconds As Integer, action As Action, ParamArray replies As Action(Of Form)()) As List(Of String)
         Dim captions As New List(Of String)
         Dim pending = Form.BeginInvoke(action)
         Dim nextReply As Integer = 0
         Dim clock = Stopwatch.StartNew()
         While Not pending.IsCompleted
-            If clock.Elapsed.TotalSeconds > 120 Then Throw New TimeoutException(String.Join(", ", captions))
+            If clock.Elapsed.TotalSeconds > seconds Then Throw New TimeoutException(String.Join(", ", captions))
             Dim dialog = Run(Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal AndAlso f.Visible))
             If dialog Is Nothing Then
                 Thread.Sleep(50)
