@@ -147,7 +147,7 @@ Public Class Form1
 
         ' Offset Math: Address (0-7) + 2 spaces = index 10.
         ' Each byte takes 2 chars, with a space after every second byte.
-        Dim charsBeforeCharCount As Integer = colIndex \ 2 * 5 + (colIndex Mod 2) * 2
+        Dim charsBeforeCharCount As Integer = (colIndex \ 2) * 5 + (colIndex Mod 2) * 2
         ' Continuing the example, column 5 gives 5\2*5 + 1*2 = 12 characters into the hex area, so
         ' its two digits start 22 characters into row 2.
         Dim targetHexCharStart As Integer = rowStartChar + 10 + charsBeforeCharCount
@@ -155,6 +155,10 @@ Public Class Form1
         ' Stops the write from touching text when the grid is shorter than expected, for example
         ' while the box is still empty before the first attach.
         If targetHexCharStart + 2 <= RichTextBoxHex.Text.Length Then
+            RichTextBoxHex.Select(targetHexCharStart, 2)
+            ' Two digits replace two digits, so the row length and every later character index
+            ' stay fixed; only the hex cell is rewritten here, not the ASCII column.
+            RichTextBoxHex.SelectedText = val.ToString("X2")
             RichTextBoxHex.Select(targetHexCharStart, 2)
 
             ' Colour priority shared by all painters: frozen red, then yellow highlight, then the
@@ -170,10 +174,6 @@ Public Class Form1
                 RichTextBoxHex.SelectionBackColor = Color.White
                 RichTextBoxHex.SelectionColor = Color.Green
             End If
-
-            ' Two digits replace two digits, so the row length and every later character index
-            ' stay fixed; only the hex cell is rewritten here, not the ASCII column.
-            RichTextBoxHex.SelectedText = val.ToString("X2")
 
             ' Sync previous snapshot in memory immediately so TimerRefresh retains the update on next tick
             If previousRamSnapshot IsNot Nothing AndAlso offset < previousRamSnapshot.Length Then
@@ -489,7 +489,7 @@ Public Class Form1
 
             ' Same layout formula as WriteMemoryByte; for column 5 the digits start 10 + 10 + 2 =
             ' 22 characters into the row.
-            Dim targetHexCharStart As Integer = rowStartChar + 10 + (targetColIndex \ 2 * 5) + (targetColIndex Mod 2 * 2)
+            Dim targetHexCharStart As Integer = rowStartChar + 10 + (targetColIndex \ 2) * 5 + (targetColIndex Mod 2) * 2
 
             ' Select the 2 hex digits (1 byte) and force render scrolls
             RichTextBoxHex.Select(targetHexCharStart, 2)
@@ -1034,7 +1034,7 @@ Public Class Form1
                 Dim hexStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(Math.Min(rIndex, RichTextBoxHex.Lines.Length - 1))
                 If hexStart < 0 Then Continue For
 
-                Dim charStartIndex As Integer = hexStart + 10 + (colIdx \ 2 * 5) + (colIdx Mod 2 * 2)
+                Dim charStartIndex As Integer = hexStart + 10 + (colIdx \ 2) * 5 + (colIdx Mod 2) * 2
                 If charStartIndex + 2 > RichTextBoxHex.Text.Length Then Continue For
 
                 RichTextBoxHex.Select(charStartIndex, 2)
@@ -1079,7 +1079,7 @@ Public Class Form1
             Dim rowStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(rowIdx)
             If rowStart < 0 Then Continue For
 
-            Dim targetHexCharStart As Integer = rowStart + 10 + (colIdx \ 2 * 5) + (colIdx Mod 2 * 2)
+            Dim targetHexCharStart As Integer = rowStart + 10 + (colIdx \ 2) * 5 + (colIdx Mod 2) * 2
 
             If targetHexCharStart + 2 <= RichTextBoxHex.Text.Length Then
                 RichTextBoxHex.Select(targetHexCharStart, 2)
@@ -1246,6 +1246,8 @@ Public Class Form1
                         ' Target precise addresses of characters on screen directly!
                         Dim targetHexCharIdx As Integer = rowStartChar + 10 + (blockIndex * 5) + (byteInBlock * 2) + nibbleIndex
                         RichTextBoxHex.Select(targetHexCharIdx, 1)
+                        RichTextBoxHex.SelectedText = typedChar.ToString()
+                        RichTextBoxHex.Select(targetHexCharIdx, 1)
 
                         ' Override screen injection color allocations to prevent flickering for green parameters
                         If searcher IsNot Nothing AndAlso searcher.IsFrozen(absoluteOffset) Then
@@ -1258,8 +1260,6 @@ Public Class Form1
                             RichTextBoxHex.SelectionBackColor = Color.White
                             RichTextBoxHex.SelectionColor = Color.Green
                         End If
-
-                        RichTextBoxHex.SelectedText = typedChar.ToString()
 
                         ' Shift cursor down 1 character automatically jumping spaces
                         Dim directNextStart As Integer = selStart + 1
@@ -1367,7 +1367,7 @@ Public Class Form1
             Dim rowStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(rowIdx)
             If rowStart >= 0 Then
                 Dim colIdx As Integer = foundIndex Mod 16
-                Dim charStart As Integer = rowStart + 10 + (colIdx \ 2 * 5) + (colIdx Mod 2 * 2)
+                Dim charStart As Integer = rowStart + 10 + (colIdx \ 2) * 5 + (colIdx Mod 2) * 2
                 RichTextBoxHex.Select(charStart, 2)
                 RichTextBoxHex.ScrollToCaret()
             End If
@@ -1516,12 +1516,13 @@ Public Class Form1
                     Dim rowStr As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(targetRow)
                     If rowStr < 0 Then Continue For
 
-                    Dim hexCharIdx As Integer = rowStr + 10 + (colIdx \ 2 * 5) + (colIdx Mod 2 * 2)
+                    Dim hexCharIdx As Integer = rowStr + 10 + (colIdx \ 2) * 5 + (colIdx Mod 2) * 2
                     If hexCharIdx + 2 <= RichTextBoxHex.Text.Length Then
+                        RichTextBoxHex.Select(hexCharIdx, 2)
+                        RichTextBoxHex.SelectedText = originalVal.ToString("X2")
                         RichTextBoxHex.Select(hexCharIdx, 2)
                         RichTextBoxHex.SelectionBackColor = Color.White
                         RichTextBoxHex.SelectionColor = Color.Blue
-                        RichTextBoxHex.SelectedText = originalVal.ToString("X2")
                     End If
                 Next
 
@@ -1608,7 +1609,7 @@ Public Class Form1
                 Dim dynamicHexStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(Math.Min(dynamicRow, RichTextBoxHex.Lines.Length - 1))
                 If dynamicHexStart < 0 Then Continue For
 
-                Dim charStartIndex As Integer = dynamicHexStart + 10 + (wrappedColIdx \ 2 * 5) + (wrappedColIdx Mod 2 * 2)
+                Dim charStartIndex As Integer = dynamicHexStart + 10 + (wrappedColIdx \ 2) * 5 + (wrappedColIdx Mod 2) * 2
                 If charStartIndex + 2 <= RichTextBoxHex.Text.Length Then
                     RichTextBoxHex.Select(charStartIndex, 2)
                     RichTextBoxHex.SelectionBackColor = Color.Red
@@ -1653,7 +1654,7 @@ Public Class Form1
                 For j As Integer = 0 To 15
                     Dim targetOffset As Integer = startOffset + j
                     Dim targetCol As Integer = colIdx + j
-                    Dim targetHexCharStart As Integer = rowStart + 10 + (targetCol \ 2 * 5) + (targetCol Mod 2 * 2)
+                    Dim targetHexCharStart As Integer = rowStart + 10 + (targetCol \ 2) * 5 + (targetCol Mod 2) * 2
 
                     If targetHexCharStart + 2 <= RichTextBoxHex.Text.Length Then
                         RichTextBoxHex.Select(targetHexCharStart, 2)
@@ -1860,7 +1861,7 @@ Public Class Form1
         Dim rowStartChar As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(targetRowIndex)
         If rowStartChar < 0 Then Exit Sub
 
-        Dim charsBeforeHexCount As Integer = targetColIndex \ 2 * 5 + (targetColIndex Mod 2) * 2
+        Dim charsBeforeHexCount As Integer = (targetColIndex \ 2) * 5 + (targetColIndex Mod 2) * 2
         Dim targetHexCharStart As Integer = rowStartChar + 10 + charsBeforeHexCount
 
         ' Select the cell index visually to pinpoint updates and scroll the parent display to match
@@ -1984,8 +1985,10 @@ Public Class Form1
                 End If
 
                 ' Update Hex characters natively
-                Dim targetHexCharStart As Integer = rowStartChar + 10 + (colIdx \ 2 * 5) + (colIdx Mod 2 * 2)
+                Dim targetHexCharStart As Integer = rowStartChar + 10 + (colIdx \ 2) * 5 + (colIdx Mod 2) * 2
                 If targetHexCharStart + 2 <= RichTextBoxHex.Text.Length Then
+                    RichTextBoxHex.Select(targetHexCharStart, 2)
+                    RichTextBoxHex.SelectedText = currentData(i).ToString("X2")
                     RichTextBoxHex.Select(targetHexCharStart, 2)
 
                     ' value was changed by running game
@@ -1999,8 +2002,6 @@ Public Class Form1
                         RichTextBoxHex.SelectionBackColor = Color.White
                         RichTextBoxHex.SelectionColor = Color.Blue
                     End If
-
-                    RichTextBoxHex.SelectedText = currentData(i).ToString("X2")
                 End If
 
                 ' Apply color to ASCII string char on the right panel
@@ -2010,6 +2011,8 @@ Public Class Form1
                 ' builder.
                 If targetAsciiCharIdx < RichTextBoxHex.Text.Length Then
                     Dim asciiChar As Char = If(currentData(i) >= 32 AndAlso currentData(i) <= 126, Chr(currentData(i)), "."c)
+                    RichTextBoxHex.Select(targetAsciiCharIdx, 1)
+                    RichTextBoxHex.SelectedText = asciiChar.ToString()
                     RichTextBoxHex.Select(targetAsciiCharIdx, 1)
 
                     If searcher IsNot Nothing AndAlso searcher.IsFrozen(i) Then
@@ -2022,8 +2025,6 @@ Public Class Form1
                         RichTextBoxHex.SelectionBackColor = Color.White
                         RichTextBoxHex.SelectionColor = Color.Blue
                     End If
-
-                    RichTextBoxHex.SelectedText = asciiChar.ToString()
                 End If
 
                 ' Updated after both cells are painted, so the byte is not seen as changed again

@@ -329,7 +329,7 @@ Public Class Form1Tests
         Assert.Matches("^80007000 +68 +104", ResultRows()(2))
 
         w.Answer(Sub() w.ContextItem("hexContextMenu", "Search Value").PerformClick(), AttachedWindow.Typed("$A5"))
-        Assert.Contains(ResultRows(), Function(r) r.StartsWith("80001234   A5"))
+        Assert.Contains(ResultRows(), Function(r) Text.RegularExpressions.Regex.IsMatch(r, "^80001234 +A5 "))
         Assert.StartsWith("RAM Scan Found: ", w.Run(Function() w.Form.LabelSearchCount.Text))
     End Sub
 

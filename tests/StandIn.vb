@@ -128,7 +128,7 @@ Public Class AttachedWindow
     ''' </summary>
     Public Function CellStart(offset As Integer) As Integer
         Dim col As Integer = offset Mod 16
-        Return Form.RichTextBoxHex.GetFirstCharIndexFromLine(offset \ 16) + 10 + col \ 2 * 5 + col Mod 2 * 2
+        Return Form.RichTextBoxHex.GetFirstCharIndexFromLine(offset \ 16) + 10 + (col \ 2) * 5 + (col Mod 2) * 2
     End Function
 
     Public Sub SelectCells(offset As Integer, length As Integer)
