@@ -53,6 +53,14 @@ Public Class Form1Tests
         Return w.Run(Function() w.Form.ListBoxSearchResults.Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToList())
     End Function
 
+    Private Sub FirstScan(sizeButton As Func(Of RadioButton), value As String)
+        w.Run(Sub()
+                  sizeButton().Checked = True
+                  w.Form.TextBoxSearchValue.Text = value
+                  w.Press(w.Form.ButtonFirstScan)
+              End Sub)
+    End Sub
+
     Private Sub PressKey(keyData As Keys)
         w.Run(Sub() w.Handler("Form1_KeyDown")(New KeyEventArgs(keyData)))
     End Sub
@@ -174,12 +182,8 @@ Public Class Form1Tests
         Assert.Equal(New Byte() {&HA5}, fromGrid.Value)
         Assert.Equal("80001234 ????", fromGrid.CodeString)
 
-        w.Run(Sub()
-                  w.Form.RadioButton2.Checked = True
-                  w.Form.TextBoxSearchValue.Text = "0x2468"
-                  w.Press(w.Form.ButtonFirstScan)
-                  w.Form.ListBoxSearchResults.SelectedIndex = 2
-              End Sub)
+        FirstScan(Function() w.Form.RadioButton2, "0x2468")
+        w.Run(Sub() w.Form.ListBoxSearchResults.SelectedIndex = 2)
         w.Answer(Sub() w.ContextItem("searchContextMenu", "Add Selection").PerformClick(), AttachedWindow.Ok)
         Dim fromRow = w.Run(Function() w.Form.cheatList.Last())
         Assert.Equal(&H7000, fromRow.Address)
@@ -297,28 +301,23 @@ Public Class Form1Tests
         Assert.Empty(w.Field(Of HashSet(Of Integer))("highlightedOffsets"))
         Assert.Equal(Color.White, CellColors(&H1234)(1))
 
-        ' The frame counter at 0x40 counts about 60 a second; frozen, it is written back every tick.
-        w.SelectCells(&H40, 9)
+        ' Frozen bytes are written back on every tick, whatever else writes them meanwhile.
+        w.SelectCells(&HC000, 4)
         Assert.Contains("Value Frozen", w.Answer(Sub() w.ContextItem("hexContextMenu", "Freeze Value").PerformClick(), AttachedWindow.Ok))
-        Dim frozen As UInteger = BitConverter.ToUInt32(Searcher().FrozenAddresses(&H40), 0)
-        Assert.Equal(Color.Red, CellColors(&H43)(1))
-        For i = 1 To 10
-            Thread.Sleep(300)
-            Assert.InRange(BitConverter.ToUInt32(w.Ram(&H40, 4), 0), frozen, frozen + 60UI)
-        Next
+        Assert.Equal(New Byte() {0, 0}, Searcher().FrozenAddresses(&HC000))
+        w.Memory.WriteRAMByte(&HC001, &H77)
+        Assert.True(w.WaitFor(Function() w.Ram(&HC001)(0) = 0))
 
-        w.SelectCells(&H40, 0)
+        w.SelectCells(&HC000, 0)
         Assert.Contains("Value Unfrozen", w.Answer(Sub() w.ContextItem("hexContextMenu", "Unfreeze Value").PerformClick(), AttachedWindow.Ok))
-        Assert.True(w.WaitFor(Function() BitConverter.ToUInt32(w.Ram(&H40, 4), 0) > frozen + 200UI))
+        w.Memory.WriteRAMByte(&HC001, &H77)
+        Thread.Sleep(1000)
+        Assert.Equal(New Byte() {&H77}, w.Ram(&HC001))
     End Sub
 
     <Fact>
     Public Sub ExactScansListLiveValuesAtTheChosenSize()
-        w.Run(Sub()
-                  w.Form.RadioButton4.Checked = True
-                  w.Form.TextBoxSearchValue.Text = "0x13572468"
-                  w.Press(w.Form.ButtonFirstScan)
-              End Sub)
+        FirstScan(Function() w.Form.RadioButton4, "0x13572468")
         Assert.Equal("RAM Scan Found: 1 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
         Assert.Equal("324478056", w.Run(Function() w.Form.TextBoxSearchValue.Text))
         Assert.Matches("^80007000 +13572468 +324478056", ResultRows()(2))
@@ -335,11 +334,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub RelativeScansFollowTheFrameCounter()
-        w.Run(Sub()
-                  w.Form.RadioButton4.Checked = True
-                  w.Form.TextBoxSearchValue.Text = ""
-                  w.Press(w.Form.ButtonFirstScan)
-              End Sub)
+        FirstScan(Function() w.Form.RadioButton4, "")
         Assert.Equal("Snapshot Created: 2097152 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
         w.Run(Sub() w.Press(w.Form.ButtonUnknownValue))
         Thread.Sleep(300)
@@ -355,10 +350,8 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub ResultRowsGoToTheirByteAndCopyTheirAddress()
+        FirstScan(Function() w.Form.RadioButton4, "324478056")
         w.Run(Sub()
-                  w.Form.RadioButton4.Checked = True
-                  w.Form.TextBoxSearchValue.Text = "324478056"
-                  w.Press(w.Form.ButtonFirstScan)
                   w.Form.ListBoxSearchResults.SelectedIndex = 2
                   w.Handler("ListBoxSearchResults_DoubleClick")(EventArgs.Empty)
               End Sub)
