@@ -26,45 +26,44 @@ Public Class StandInEmulator
 End Class
 
 ''' <summary>
-''' One Form1, shown, attached once to a stand-in emulator started from a known RAM dump (attaching
-''' takes minutes under Mono), living on a UI thread of its own whose message loop runs the timers.
+''' One Form1, shown once so that it loads and then hidden (a hidden grid fills faster), attached once
+''' to a stand-in emulator started from a known RAM dump (attaching takes minutes under Mono), living
+''' on a UI thread of its own whose message loop runs the timers.
 ''' Tests reach it through Run, and answer the dialogs that a handler opens through Answer.
 ''' </summary>
 Public Class AttachedWindow
     Implements IDisposable
 
-    Public Const RamSize As Integer = 2097152
-    Public ReadOnly Dump(RamSize - 1) As Byte
     Public ReadOnly Emulator As StandInEmulator
     Public ReadOnly Memory As New PsxfinMemoryViewer.PsxfinMemory()
     Public Form As PsxfinMemoryViewer.Form1
-    Public ReadOnly UiThread As Thread
 
     Public Sub New()
-        Dump(&H1234) = &HA5
-        Text.Encoding.ASCII.GetBytes("HELLOPSX").CopyTo(Dump, &H2000)
-        Text.Encoding.ASCII.GetBytes("HELLOPSX").CopyTo(Dump, &H3000)
-        Dump(&H4000) = &HCA : Dump(&H4001) = &HFE
+        Dim dump(2097151) As Byte
+        dump(&H1234) = &HA5
+        Text.Encoding.ASCII.GetBytes("HELLOPSX").CopyTo(dump, &H2000)
+        Text.Encoding.ASCII.GetBytes("HELLOPSX").CopyTo(dump, &H3000)
+        dump(&H4000) = &HCA : dump(&H4001) = &HFE
         For Each offset In {&H5000, &H5010, &H5020}
-            Dump(offset) = &HDE : Dump(offset + 1) = &HAD : Dump(offset + 2) = &HBE
+            dump(offset) = &HDE : dump(offset + 1) = &HAD : dump(offset + 2) = &HBE
         Next
-        BitConverter.GetBytes(&H13572468).CopyTo(Dump, &H7000)
+        BitConverter.GetBytes(&H13572468).CopyTo(dump, &H7000)
         Dim dumpPath As String = Path.GetTempFileName()
-        File.WriteAllBytes(dumpPath, Dump)
+        File.WriteAllBytes(dumpPath, dump)
         Emulator = New StandInEmulator(dumpPath)
         Memory.Attach(Emulator.Process.Id)
 
         Dim shown As New ManualResetEventSlim()
-        UiThread = New Thread(Sub()
-                                  Form = New PsxfinMemoryViewer.Form1()
-                                  Form.Show()
-                                  Form.Hide()
-                                  shown.Set()
-                                  Application.Run()
-                              End Sub)
-        UiThread.SetApartmentState(ApartmentState.STA)
-        UiThread.IsBackground = True
-        UiThread.Start()
+        Dim uiThread As New Thread(Sub()
+                                       Form = New PsxfinMemoryViewer.Form1()
+                                       Form.Show()
+                                       Form.Hide()
+                                       shown.Set()
+                                       Application.Run()
+                                   End Sub)
+        uiThread.SetApartmentState(ApartmentState.STA)
+        uiThread.IsBackground = True
+        uiThread.Start()
         shown.Wait()
         Dim captions = AnswerWithin(1200, Sub()
                                               Form.ComboBoxProcesses.SelectedItem = "psxfin.exe"
