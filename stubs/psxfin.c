@@ -20,8 +20,8 @@ int main(int argc, char **argv)
 {
     void *image = mmap((void *)(RAM_POINTER_ADDRESS & ~0xFFF), 4096, PROT_READ | PROT_WRITE,
                        MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
-    uint8_t *ram = mmap(0, RAM_SIZE + 4096, PROT_READ | PROT_WRITE,
-                        MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
+    uint8_t *ram = mmap((void *)0x10000000, RAM_SIZE + 4096, PROT_READ | PROT_WRITE,
+                        MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
     if (image == MAP_FAILED || ram == MAP_FAILED) {
         perror("psxfin: mmap");
         return 1;
