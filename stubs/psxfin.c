@@ -13,6 +13,7 @@
 
 #define RAM_POINTER_ADDRESS 0x5C7F00
 #define REGISTERS_POINTER_ADDRESS 0x5C7F04
+#define RAM_ADDRESS 0x10000000
 #define RAM_SIZE 2097152
 #define FRAME_COUNTER_OFFSET 0x40
 
@@ -20,7 +21,7 @@ int main(int argc, char **argv)
 {
     void *image = mmap((void *)(RAM_POINTER_ADDRESS & ~0xFFF), 4096, PROT_READ | PROT_WRITE,
                        MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
-    uint8_t *ram = mmap((void *)0x10000000, RAM_SIZE + 4096, PROT_READ | PROT_WRITE,
+    uint8_t *ram = mmap((void *)RAM_ADDRESS, RAM_SIZE + 4096, PROT_READ | PROT_WRITE,
                         MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
     if (image == MAP_FAILED || ram == MAP_FAILED) {
         perror("psxfin: mmap");
