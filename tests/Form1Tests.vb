@@ -53,9 +53,9 @@ Public Class Form1Tests
         Return w.Run(Function() w.Form.ListBoxSearchResults.Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToList())
     End Function
 
-    Private Sub FirstScan(sizeButton As Func(Of RadioButton), value As String)
+    Private Sub FirstScan(sizeButton As RadioButton, value As String)
         w.Run(Sub()
-                  sizeButton().Checked = True
+                  sizeButton.Checked = True
                   w.Form.TextBoxSearchValue.Text = value
                   w.Press(w.Form.ButtonFirstScan)
               End Sub)
@@ -182,7 +182,7 @@ Public Class Form1Tests
         Assert.Equal(New Byte() {&HA5}, fromGrid.Value)
         Assert.Equal("80001234 ????", fromGrid.CodeString)
 
-        FirstScan(Function() w.Form.RadioButton2, "0x2468")
+        FirstScan(w.Form.RadioButton2, "0x2468")
         w.Run(Sub() w.Form.ListBoxSearchResults.SelectedIndex = 2)
         w.Answer(Sub() w.ContextItem("searchContextMenu", "Add Selection").PerformClick(), AttachedWindow.Ok)
         Dim fromRow = w.Run(Function() w.Form.cheatList.Last())
@@ -317,7 +317,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub ExactScansListLiveValuesAtTheChosenSize()
-        FirstScan(Function() w.Form.RadioButton4, "0x13572468")
+        FirstScan(w.Form.RadioButton4, "0x13572468")
         Assert.Equal("RAM Scan Found: 1 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
         Assert.Equal("324478056", w.Run(Function() w.Form.TextBoxSearchValue.Text))
         Assert.Matches("^80007000 +13572468 +324478056", ResultRows()(2))
@@ -334,7 +334,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub RelativeScansFollowTheFrameCounter()
-        FirstScan(Function() w.Form.RadioButton4, "")
+        FirstScan(w.Form.RadioButton4, "")
         Assert.Equal("Snapshot Created: 2097152 addresses", w.Run(Function() w.Form.LabelSearchCount.Text))
         w.Run(Sub() w.Press(w.Form.ButtonUnknownValue))
         Thread.Sleep(300)
@@ -350,7 +350,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub ResultRowsGoToTheirByteAndCopyTheirAddress()
-        FirstScan(Function() w.Form.RadioButton4, "324478056")
+        FirstScan(w.Form.RadioButton4, "324478056")
         w.Run(Sub()
                   w.Form.ListBoxSearchResults.SelectedIndex = 2
                   w.Handler("ListBoxSearchResults_DoubleClick")(EventArgs.Empty)
