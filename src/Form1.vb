@@ -601,10 +601,10 @@ Public Class Form1
         If byteList.Count = 0 Then byteList.Add(0)
         Dim sizeBytes As Byte() = byteList.ToArray()
 
-        ' Value is stored reversed, FF 0F in that example; the tick reads it from the end, so it
-        ' writes 0F at 0x6366C and FF at 0x6366D, the order the digits appear in the row.
+        ' The row shows the value little-endian, so its digits already hold the bytes reversed, 0F FF
+        ' in that example; the tick reads Value from the end, so it writes FF at 0x6366C and 0F at
+        ' 0x6366D, the order the bytes have in RAM.
         Dim reversedHex As Byte() = DirectCast(sizeBytes.Clone(), Byte())
-        Array.Reverse(reversedHex)
 
         ' Format nicely as 8006366C 0FFF (Looks great on the cheat page!)
         Dim cheatStr As String = $"{addrStr} {hexStr}"
@@ -873,10 +873,10 @@ Public Class Form1
                 Dim writeLen As Integer = byteList.Count
 
                 If selLen > 0 Then
-                    ' The character just after the selection marks the end; if it falls outside
-                    ' the hex area, an estimate of one byte per three selected characters is used,
-                    ' e.g. 9 characters add 3.
-                    Dim endRangeOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen)
+                    ' The last selected character marks the end; if it falls outside the hex
+                    ' area, an estimate of one byte per three selected characters is used, e.g. 9
+                    ' characters add 3.
+                    Dim endRangeOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen - 1)
                     If endRangeOffset < parsedOffset Then
                         endRangeOffset = parsedOffset + selLen \ 3
                     End If
@@ -927,14 +927,14 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' With no selection the length defaults to 2 characters, the digits of one byte. The last
+    ''' With no selection the length defaults to 1 character, so the byte at the caret. The last
     ''' selected character gives the end offset, and an end outside the hex area falls back to a
     ''' single byte.
     ''' </summary>
     Private Sub OnContextMenuAddCheatClick(sender As Object, e As EventArgs)
         Dim selStart As Integer = RichTextBoxHex.SelectionStart
         Dim selLen As Integer = RichTextBoxHex.SelectionLength
-        If selLen <= 0 Then selLen = 2
+        If selLen <= 0 Then selLen = 1
 
         Dim startOffset As Integer = GetMemoryOffsetFromCharIndex(selStart)
         Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen - 1)
@@ -1000,7 +1000,7 @@ Public Class Form1
         Dim selLen As Integer = RichTextBoxHex.SelectionLength
 
         ' If no bytes are actively highlighted, grab the immediate single cursor node character slot instead
-        If selLen <= 0 Then selLen = 2
+        If selLen <= 0 Then selLen = 1
 
         Dim startOffset As Integer = GetMemoryOffsetFromCharIndex(selStart)
         Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen - 1)
@@ -1290,7 +1290,7 @@ Public Class Form1
                     patternList.Add(hexByte)
                 End If
             Next
-        ElseIf cleanInput.Contains(" ") Then
+        ElseIf isHex AndAlso cleanInput.Contains(" ") Then
             Dim parts As String() = cleanInput.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             For Each part In parts
                 Dim hexByte As Byte
@@ -1540,8 +1540,8 @@ Public Class Form1
 
     ''' <summary>
     ''' Parsing matches the First Scan button: a 0x or $ prefix means hex, otherwise decimal, and a
-    ''' failed parse leaves 0. CUInt accepts only 0 to 4294967295 and raises OverflowException
-    ''' outside that. The box gets the decimal value so Next Scan reuses it.
+    ''' failed parse leaves 0. Values outside 0 to 4294967295, which CUInt cannot take, are
+    ''' refused with a warning. The box gets the decimal value so Next Scan reuses it.
     ''' </summary>
     Private Sub OnContextMenuSearchValueClick(sender As Object, e As EventArgs)
         Dim input As String = InputBox("Enter value to scan in live RAM:", "Search RAM Value", "0")
@@ -1554,6 +1554,10 @@ Public Class Form1
             Long.TryParse(input, Globalization.NumberStyles.Integer, Nothing, searchNum)
         End If
 
+        If searchNum < 0 OrElse searchNum > UInteger.MaxValue Then
+            MessageBox.Show("Please enter a value from 0 to 4294967295.", "Invalid Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
         Dim searchUInt As UInteger = CUInt(searchNum)
 
         TextBoxSearchValue.Text = searchUInt.ToString()
@@ -1574,7 +1578,7 @@ Public Class Form1
         Dim selLen As Integer = RichTextBoxHex.SelectionLength
 
         ' If no range is highlighted, grab single characters chosen by position
-        If selLen <= 0 Then selLen = 2
+        If selLen <= 0 Then selLen = 1
 
         Dim startOffset As Integer = GetMemoryOffsetFromCharIndex(selStart)
         Dim endOffset As Integer = GetMemoryOffsetFromCharIndex(selStart + selLen - 1)
@@ -1630,8 +1634,8 @@ Public Class Form1
 
     ''' <summary>
     ''' Removes only the entry keyed by the caret's offset, so the caret must be on the first byte
-    ''' of the frozen range; the 16 cells from the caret are then repainted yellow or default blue
-    ''' according to highlightedOffsets.
+    ''' of the frozen range; the range's cells are then repainted red if still frozen, else yellow or
+    ''' default blue according to highlightedOffsets.
     ''' </summary>
     Private Sub OnContextMenuUnfreezeClick(sender As Object, e As EventArgs)
         Dim selStart As Integer = RichTextBoxHex.SelectionStart
@@ -1639,6 +1643,7 @@ Public Class Form1
         If startOffset < 0 Then Exit Sub
 
         If searcher.IsFrozen(startOffset) Then
+            Dim frozenLen As Integer = searcher.FrozenAddresses(startOffset).Length
             searcher.FrozenAddresses.Remove(startOffset)
 
             ' Suspend rendering during bulk restoration
@@ -1651,14 +1656,17 @@ Public Class Form1
             Dim rowStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(rowIdx)
             If rowStart >= 0 Then
                 ' Reset color to either yellow (if still highlighted) or white/blue default updates
-                For j As Integer = 0 To 15
+                For j As Integer = 0 To frozenLen - 1
                     Dim targetOffset As Integer = startOffset + j
-                    Dim targetCol As Integer = colIdx + j
-                    Dim targetHexCharStart As Integer = rowStart + 10 + (targetCol \ 2) * 5 + (targetCol Mod 2) * 2
+                    Dim targetCol As Integer = targetOffset Mod 16
+                    Dim targetHexCharStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(targetOffset \ 16) + 10 + (targetCol \ 2) * 5 + (targetCol Mod 2) * 2
 
                     If targetHexCharStart + 2 <= RichTextBoxHex.Text.Length Then
                         RichTextBoxHex.Select(targetHexCharStart, 2)
-                        If highlightedOffsets.Contains(targetOffset) Then
+                        If searcher.IsFrozen(targetOffset) Then
+                            RichTextBoxHex.SelectionBackColor = Color.Red
+                            RichTextBoxHex.SelectionColor = Color.White
+                        ElseIf highlightedOffsets.Contains(targetOffset) Then
                             RichTextBoxHex.SelectionBackColor = Color.Yellow
                             RichTextBoxHex.SelectionColor = Color.Black
                         Else
@@ -1711,6 +1719,10 @@ Public Class Form1
             Long.TryParse(input, Globalization.NumberStyles.Integer, Nothing, searchNum)
         End If
 
+        If searchNum < 0 OrElse searchNum > UInteger.MaxValue Then
+            MessageBox.Show("Please enter a value from 0 to 4294967295.", "Invalid Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
         Dim searchUInt As UInteger = CUInt(searchNum)
 
         ' Force text box to display the decimal representation
@@ -1750,6 +1762,10 @@ Public Class Form1
             Long.TryParse(input, Globalization.NumberStyles.Integer, Nothing, searchNum)
         End If
 
+        If searchNum < 0 OrElse searchNum > UInteger.MaxValue Then
+            MessageBox.Show("Please enter a value from 0 to 4294967295.", "Invalid Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
         Dim searchUInt As UInteger = CUInt(searchNum)
         Dim count As Integer = searcher.NextScanExact(searchUInt, size)
         UpdateSearchResultsList()
@@ -2047,9 +2063,9 @@ Public Class Form1
     ' FILE SAVING AND LOAD STATES MENU HANDLERS
     ' ==========================================================
     Private Sub OnMenuSaveStateClick(sender As Object, e As EventArgs)
-        ' The file is previousRamSnapshot, not a fresh read: the tick refreshes it only for rows
-        ' that were in view, plus bytes written through this form. Requiring exactly the RAM size
-        ' keeps the file loadable by OnMenuLoadStateClick.
+        ' The file is a fresh read of RAM, not previousRamSnapshot, which the tick refreshes only
+        ' for rows that were in view. The snapshot shows that an attach has filled the grid; a
+        ' failed read writes nothing and reports the save as failed.
         If previousRamSnapshot Is Nothing OrElse previousRamSnapshot.Length <> GetRamSize() Then
             MessageBox.Show("No RAM snapshot available! Please attach to the emulator first.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
@@ -2065,7 +2081,7 @@ Public Class Form1
                     ' The timer is stopped while writing and restarted in Finally whether or not
                     ' the write succeeds.
                     TimerRefresh.Stop()
-                    File.WriteAllBytes(sfd.FileName, previousRamSnapshot)
+                    File.WriteAllBytes(sfd.FileName, ReadMemory(0, GetRamSize()))
                     MessageBox.Show($"Successfully saved 2MB RAM state to:{vbCrLf}{sfd.FileName}", "Save Complete", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 Catch ex As Exception
                     MessageBox.Show($"Failed to save RAM state: {ex.Message}", "Save Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -2077,8 +2093,8 @@ Public Class Form1
     End Sub
 
     Private Sub OnMenuLoadStateClick(sender As Object, e As EventArgs)
-        ' Requires an attach because loaded bytes are compared with and written into the shadow
-        ' copy.
+        ' Requires an attach, as Save does; the tick then repaints the loaded bytes against the
+        ' shadow copy.
         If previousRamSnapshot Is Nothing Then
             MessageBox.Show("Please attach to the emulator first before loading a state.", "Error", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Sub
@@ -2103,15 +2119,16 @@ Public Class Form1
                     End If
 
                     byteData1 = byteData
+                    Dim liveData As Byte() = ReadMemory(0, GetRamSize())
 
-                    ' Write back to PSX memories and snapshot arrays seamlessly
+                    ' Write back to PSX memories
                     For i As Integer = 0 To byteData1.Length - 1
-                        ' Only bytes that differ from the shadow copy are written, and the copy is
-                        ' updated as they go, so the tick treats them as unchanged. The writes go
-                        ' through psxMem directly, so they are not recorded for restore.
-                        If previousRamSnapshot(i) <> byteData1(i) Then
+                        ' Only bytes that differ from live RAM are written. The shadow copy keeps
+                        ' what the grid shows, so the tick repaints the loaded bytes as their rows
+                        ' come into view. The writes go through psxMem directly, so they are not
+                        ' recorded for restore.
+                        If liveData(i) <> byteData1(i) Then
                             psxMem.WriteRAMByte(i, byteData1(i))
-                            previousRamSnapshot(i) = byteData1(i)
                         End If
                     Next
 

@@ -187,11 +187,11 @@ Public Class Form1Tests
         w.Answer(Sub() w.ContextItem("searchContextMenu", "Add Selection").PerformClick(), AttachedWindow.Ok)
         Dim fromRow = w.Run(Function() w.Form.cheatList.Last())
         Assert.Equal(&H7000, fromRow.Address)
-        Assert.Equal(New Byte() {&H68, &H24}, fromRow.Value)
         Assert.Equal("80007000 2468", fromRow.CodeString)
+        ' The row shows the value 2468 that RAM holds as 68 24, and the cheat keeps it so.
+        Thread.Sleep(1000)
         w.Run(Sub() w.Form.cheatList.Clear())
-        w.Memory.WriteRAMByte(&H7000, &H68)
-        w.Memory.WriteRAMByte(&H7001, &H24)
+        Assert.Equal(New Byte() {&H68, &H24}, w.Ram(&H7000, 2))
     End Sub
 
     ' --- The registers window ---
@@ -239,6 +239,12 @@ Public Class Form1Tests
         w.SelectCells(&H9200, 4)
         w.Run(Sub() w.ContextItem("hexContextMenu", "Copy").PerformClick())
         Assert.Equal("0102", w.Run(Function() Clipboard.GetText()))
+
+        ' Two bytes pasted on one selected byte ask first, then fill only that byte.
+        w.Run(Sub() Clipboard.SetText("0A0B"))
+        w.SelectCells(&H9300, 2)
+        Assert.Contains("Warning", w.Answer(Sub() w.ContextItem("hexContextMenu", "Paste").PerformClick(), AttachedWindow.Yes))
+        Assert.Equal(New Byte() {&HA, 0}, w.Ram(&H9300, 2))
     End Sub
 
     <Fact>
@@ -261,6 +267,10 @@ Public Class Form1Tests
         Assert.Equal(w.Run(Function() w.CellStart(&H2000)), Selected()(0))
 
         Assert.Contains("Not Found", w.Answer(Sub() w.ContextItem("hexContextMenu", "Find").PerformClick(), AttachedWindow.Typed("NOSUCHTEXT"), AttachedWindow.Ok))
+
+        ' A phrase with a space is text too.
+        w.Answer(Sub() w.ContextItem("hexContextMenu", "Find").PerformClick(), AttachedWindow.Typed("GAME OVER"))
+        Assert.Equal(w.Run(Function() w.CellStart(&H6000)), Selected()(0))
     End Sub
 
     <Fact>
@@ -313,6 +323,12 @@ Public Class Form1Tests
         w.Memory.WriteRAMByte(&HC001, &H77)
         Thread.Sleep(1000)
         Assert.Equal(New Byte() {&H77}, w.Ram(&HC001))
+
+        ' With no selection, the caret's byte alone is frozen, even from its second digit.
+        w.Run(Sub() w.Form.RichTextBoxHex.Select(w.CellStart(&HC100) + 1, 0))
+        w.Answer(Sub() w.ContextItem("hexContextMenu", "Freeze Value").PerformClick(), AttachedWindow.Ok)
+        Assert.Equal(1, Searcher().FrozenAddresses(&HC100).Length)
+        Searcher().FrozenAddresses.Remove(&HC100)
     End Sub
 
     <Fact>
@@ -330,6 +346,12 @@ Public Class Form1Tests
         w.Answer(Sub() w.ContextItem("hexContextMenu", "Search Value").PerformClick(), AttachedWindow.Typed("$A5"))
         Assert.Contains(ResultRows(), Function(r) Text.RegularExpressions.Regex.IsMatch(r, "^80001234 +A5 "))
         Assert.StartsWith("RAM Scan Found: ", w.Run(Function() w.Form.LabelSearchCount.Text))
+
+        ' Values outside 0 to 4294967295 are refused, not a crash.
+        w.Run(Sub() w.Form.TextBoxSearchValue.Text = "-1")
+        Assert.Contains("Invalid Value", w.Answer(Sub() w.Press(w.Form.ButtonFirstScan), AttachedWindow.Ok))
+        Assert.Contains("Invalid Value", w.Answer(Sub() w.Press(w.Form.ButtonNextScan), AttachedWindow.Ok))
+        Assert.Contains("Invalid Value", w.Answer(Sub() w.ContextItem("hexContextMenu", "Search Value").PerformClick(), AttachedWindow.Typed("4294967296"), AttachedWindow.Ok))
     End Sub
 
     <Fact>
@@ -381,18 +403,32 @@ Public Class Form1Tests
     End Function
 
     <Fact>
-    Public Sub SaveDumpWritesTheSnapshotAndLoadStateWritesItBack()
+    Public Sub SaveDumpWritesTheRamAndLoadStateWritesItBack()
         Dim saved As String = Path.Combine(Path.GetTempPath(), "psxfin-test-save.bin")
         File.Delete(saved)
+        ' Rows out of view, whose bytes the game changed, are saved as RAM holds them now.
+        w.Run(Sub()
+                  w.Form.RichTextBoxHex.Select(0, 0)
+                  w.Form.RichTextBoxHex.ScrollToCaret()
+              End Sub)
+        w.Memory.WriteRAMByte(&HB200, &H33)
+        Thread.Sleep(1000)
         Assert.Equal("Save Complete", w.Answer(Sub() w.MenuItem("File", "Save RAM Dump").PerformClick(), ChooseFile(saved, "Save"), AttachedWindow.Ok).Last())
         Dim bytes = File.ReadAllBytes(saved)
         Assert.Equal(2097152, bytes.Length)
         Assert.Equal(&HA5, bytes(&H1234))
+        Assert.Equal(&H33, bytes(&HB200))
 
         bytes(&HB000) = &H5A
+        bytes(&HB200) = 0
         File.WriteAllBytes(saved, bytes)
         Assert.Equal("Load Complete", w.Answer(Sub() w.MenuItem("File", "Load State").PerformClick(), ChooseFile(saved, "Open"), AttachedWindow.Ok).Last())
         Assert.Equal(New Byte() {&H5A}, w.Ram(&HB000))
+        Assert.Equal(New Byte() {0}, w.Ram(&HB200))
+        ' The grid shows a loaded byte once its row is in view.
+        w.SelectCells(&HB000, 0)
+        w.Run(Sub() w.Form.RichTextBoxHex.ScrollToCaret())
+        Assert.True(w.WaitFor(Function() Cell(&HB000) = "5A"))
 
         File.WriteAllBytes(saved, New Byte(1023) {})
         Assert.Contains("File Error", w.Answer(Sub() w.MenuItem("File", "Load State").PerformClick(), ChooseFile(saved, "Open"), AttachedWindow.Ok))

@@ -43,6 +43,7 @@ Public Class AttachedWindow
         dump(&H1234) = &HA5
         Text.Encoding.ASCII.GetBytes("HELLOPSX").CopyTo(dump, &H2000)
         Text.Encoding.ASCII.GetBytes("HELLOPSX").CopyTo(dump, &H3000)
+        Text.Encoding.ASCII.GetBytes("GAME OVER").CopyTo(dump, &H6000)
         dump(&H4000) = &HCA : dump(&H4001) = &HFE
         For Each offset In {&H5000, &H5010, &H5020}
             dump(offset) = &HDE : dump(offset + 1) = &HAD : dump(offset + 2) = &HBE
