@@ -1652,10 +1652,9 @@ Public Class Form1
             SendMessage(RichTextBoxHex.Handle, WM_SETREDRAW, IntPtr.Zero, IntPtr.Zero)
 
             Dim rowIdx As Integer = startOffset \ 16
-            Dim colIdx As Integer = startOffset Mod 16
             Dim rowStart As Integer = RichTextBoxHex.GetFirstCharIndexFromLine(rowIdx)
             If rowStart >= 0 Then
-                ' Reset color to either yellow (if still highlighted) or white/blue default updates
+                ' Reset color to red (if still frozen), yellow (if still highlighted) or white/blue default
                 For j As Integer = 0 To frozenLen - 1
                     Dim targetOffset As Integer = startOffset + j
                     Dim targetCol As Integer = targetOffset Mod 16
