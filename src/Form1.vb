@@ -462,7 +462,7 @@ Public Class Form1
                 MessageBox.Show($"you must add address ""{strVal}"" not ""{cleanInput}""", "Invalid Address Format", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Else
                 ' Pass the value to our core logic function
-                AddressOfShowGoto(tAddrParsed)
+                GoToAddress(tAddrParsed)
             End If
         Else
             MessageBox.Show("Invalid Hexadecimal address format!", "Parse Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -474,7 +474,7 @@ Public Class Form1
     ''' row is clamped to the grid's last line so the line index stays valid, and Select followed by
     ''' ScrollToCaret brings the byte into view.
     ''' </summary>
-    Private Sub AddressOfShowGoto(ByVal targetAddress As UInteger)
+    Private Sub GoToAddress(ByVal targetAddress As UInteger)
         Dim targetOffset As Integer = CInt(targetAddress)
         Dim targetRowIndex As Integer = targetOffset \ 16
         Dim targetColIndex As Integer = targetOffset Mod 16

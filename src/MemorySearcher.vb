@@ -201,7 +201,7 @@ Public Class MemorySearcher
                 Dim targetOffset As Integer = kvp.Key
                 Dim frozenBytes As Byte() = kvp.Value
 
-                If bytesToByteValid(frozenBytes) Then
+                If HasBytes(frozenBytes) Then
                     ' Write the frozen value back byte by byte
                     For j As Integer = 0 To frozenBytes.Length - 1
                         ' Bytes go to consecutive offsets; an entry at 0x100 with two bytes writes
@@ -213,7 +213,7 @@ Public Class MemorySearcher
         End If
     End Sub
 
-    Private Function bytesToByteValid(arr As Byte()) As Boolean
+    Private Function HasBytes(arr As Byte()) As Boolean
         Return arr IsNot Nothing AndAlso arr.Length > 0
     End Function
 End Class
