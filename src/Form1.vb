@@ -243,8 +243,7 @@ Public Class Form1
         Dim offset As Integer = GetMemoryOffsetFromCharIndex(charIndex)
 
         If offset >= 0 Then
-            Dim visualAddress As UInteger = CUInt(offset)
-            LabelCurrentAddress.Text = String.Format("[Memory - ${0}]", visualAddress.ToString("X8"))
+            LabelCurrentAddress.Text = String.Format("[Memory - ${0}]", offset.ToString("X8"))
         Else
             LabelCurrentAddress.Text = "[Memory - ]"
         End If
@@ -366,9 +365,8 @@ Public Class Form1
         ListBoxSearchResults.Items.Add(separator)
 
         For off As Integer = 0 To 65535 Step 16
-            ' Widening to Long before adding avoids mixing Integer and UInteger; offset 0x30 gives
-            ' 80000030.
-            Dim visualAddress As UInteger = CType(CType(2147483648UI, Long) + off, UInteger)
+            ' Offset 0x30 gives 80000030.
+            Dim visualAddress As UInteger = CUInt(2147483648UI + off)
             Dim addrStr As String = visualAddress.ToString("X8")
 
             ' Handlers later split rows on whitespace, so only the field order matters, address
@@ -599,12 +597,10 @@ Public Class Form1
         Next
 
         If byteList.Count = 0 Then byteList.Add(0)
-        Dim sizeBytes As Byte() = byteList.ToArray()
-
         ' The row shows the value little-endian, so its digits already hold the bytes reversed, 0F FF
         ' in that example; the tick reads Value from the end, so it writes FF at 0x6366C and 0F at
         ' 0x6366D, the order the bytes have in RAM.
-        Dim reversedHex As Byte() = DirectCast(sizeBytes.Clone(), Byte())
+        Dim valueBytes As Byte() = byteList.ToArray()
 
         ' Format nicely as 8006366C 0FFF (Looks great on the cheat page!)
         Dim cheatStr As String = $"{addrStr} {hexStr}"
@@ -613,7 +609,7 @@ Public Class Form1
         newCheat.Name = "New Search Result Cheat"
         newCheat.CodeString = cheatStr
         newCheat.Address = physicalOffset
-        newCheat.Value = reversedHex
+        newCheat.Value = valueBytes
         newCheat.IsEnabled = True
 
         ' The cheat joins cheatList before the editor opens; if the editor is cancelled cheatList
@@ -723,7 +719,7 @@ Public Class Form1
                 Dim idx As Integer = row * 16 + col
                 ' Bytes past the end of a short read show as 00.
                 Dim b As Byte = CByte(If(idx < initialData.Length, initialData(idx), 0))
-                sb.Append($"{b.ToString("X2")}")
+                sb.Append(b.ToString("X2"))
                 If col Mod 2 = 1 Then sb.Append(" ")
 
                 ' Bytes 32 to 126 show as their character and all others as a dot, the same rule
@@ -775,7 +771,7 @@ Public Class Form1
         End If
 
         ' Build the grid from the attached process memory
-        InitializeRichTextBoxGrid(2097152)
+        InitializeRichTextBoxGrid(GetRamSize())
 
         ' Snapshot original game ram for reset tracking
         originalRamSnapshot = ReadMemory(0, GetRamSize())
@@ -1810,7 +1806,7 @@ Public Class Form1
                 Dim offset As Integer = searcher.MatchingResults(i).Offset
 
                 ' Convert internal 0-based offset to Psxfin 1.13 visual memory address format
-                Dim visualAddress As UInteger = CType(CType(2147483648UI, Long) + offset, UInteger)
+                Dim visualAddress As UInteger = CUInt(2147483648UI + offset)
                 Dim addrStr As String = visualAddress.ToString("X8")
 
                 Dim hexStr As String = "??"
@@ -1920,10 +1916,10 @@ Public Class Form1
                         Dim offset As Integer = cheat.Address + j
                         ' Value holds the bytes reversed, so reading from its end restores their
                         ' order: Value 34 12 writes 12 at Address and 34 at Address+1.
-                        Dim b_val As Byte = bytes(len - 1 - j) ' reversed when stored
+                        Dim cheatByte As Byte = bytes(len - 1 - j) ' reversed when stored
 
                         If offset < GetRamSize() Then
-                            psxMem.WriteRAMByte(offset, b_val)
+                            psxMem.WriteRAMByte(offset, cheatByte)
                         End If
                     Next
                 End If
@@ -1974,8 +1970,8 @@ Public Class Form1
 
         ' A cheap first pass: if no visible byte changed, the tick returns before touching redraw
         ' or the selection.
-        For test_i As Integer = startByteOffset To endByteOffset
-            If currentData(test_i) <> previousRamSnapshot(test_i) Then
+        For scanIdx As Integer = startByteOffset To endByteOffset
+            If currentData(scanIdx) <> previousRamSnapshot(scanIdx) Then
                 hasVisualChanged = True
                 Exit For
             End If
@@ -1985,8 +1981,7 @@ Public Class Form1
         ' Suspend interface layout redraws while modifying texts
         SendMessage(RichTextBoxHex.Handle, WM_SETREDRAW, IntPtr.Zero, IntPtr.Zero)
 
-        Dim i As Integer = 0
-        For i = startByteOffset To endByteOffset
+        For i As Integer = startByteOffset To endByteOffset
             If currentData(i) <> previousRamSnapshot(i) Then
                 ' Calculate layout coordinates locally for this exact changed byte
                 Dim rowIdx As Integer = i \ 16
@@ -2107,7 +2102,6 @@ Public Class Form1
                 Try
                     TimerRefresh.Stop()
                     Dim byteData As Byte() = File.ReadAllBytes(ofd.FileName)
-                    Dim byteData1 As Byte() = Nothing
 
                     ' Enforce 2MB Psxfin profile format size
                     If byteData.Length <> GetRamSize() Then
@@ -2117,17 +2111,16 @@ Public Class Form1
                         Exit Sub
                     End If
 
-                    byteData1 = byteData
                     Dim liveData As Byte() = ReadMemory(0, GetRamSize())
 
                     ' Write back to PSX memories
-                    For i As Integer = 0 To byteData1.Length - 1
+                    For i As Integer = 0 To byteData.Length - 1
                         ' Only bytes that differ from live RAM are written. The shadow copy keeps
                         ' what the grid shows, so the tick repaints the loaded bytes as their rows
                         ' come into view. The writes go through psxMem directly, so they are not
                         ' recorded for restore.
-                        If liveData(i) <> byteData1(i) Then
-                            psxMem.WriteRAMByte(i, byteData1(i))
+                        If liveData(i) <> byteData(i) Then
+                            psxMem.WriteRAMByte(i, byteData(i))
                         End If
                     Next
 
