@@ -101,9 +101,9 @@ Partial Public Class CpuRegistersForm
                 Next
             Else
                 ' Register block not available yet
-                For reset As Integer = 0 To 34
-                    lvRegisters.Items(reset).SubItems(2).Text = "--------"
-                    lvRegisters.Items(reset).SubItems(3).Text = "Waiting for Ptr"
+                For idx As Integer = 0 To 34
+                    lvRegisters.Items(idx).SubItems(2).Text = "--------"
+                    lvRegisters.Items(idx).SubItems(3).Text = "Waiting for Ptr"
                 Next
             End If
         End If
