@@ -1535,14 +1535,11 @@ Public Class Form1
     End Sub
 
     ''' <summary>
-    ''' Parsing matches the First Scan button: a 0x or $ prefix means hex, otherwise decimal, and a
-    ''' failed parse leaves 0. Values outside 0 to 4294967295, which CUInt cannot take, are
-    ''' refused with a warning. The box gets the decimal value so Next Scan reuses it.
+    ''' The value typed for a scan: a 0x or $ prefix means hex, otherwise decimal, and a failed
+    ''' parse gives 0. Values outside 0 to 4294967295, which CUInt cannot take, get a warning and
+    ''' Nothing.
     ''' </summary>
-    Private Sub OnContextMenuSearchValueClick(sender As Object, e As EventArgs)
-        Dim input As String = InputBox("Enter value to scan in live RAM:", "Search RAM Value", "0")
-        If String.IsNullOrEmpty(input) Then Exit Sub
-
+    Private Function ParseScanValue(input As String) As UInteger?
         Dim searchNum As Long = 0
         If input.StartsWith("0x", StringComparison.OrdinalIgnoreCase) OrElse input.StartsWith("$") Then
             Long.TryParse(input.Replace("0x", "").Replace("0X", "").Replace("$", ""), Globalization.NumberStyles.HexNumber, Nothing, searchNum)
@@ -1552,9 +1549,22 @@ Public Class Form1
 
         If searchNum < 0 OrElse searchNum > UInteger.MaxValue Then
             MessageBox.Show("Please enter a value from 0 to 4294967295.", "Invalid Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Exit Sub
+            Return Nothing
         End If
-        Dim searchUInt As UInteger = CUInt(searchNum)
+        Return CUInt(searchNum)
+    End Function
+
+    ''' <summary>
+    ''' Parsing goes through ParseScanValue, as the First Scan button's does. The box gets the
+    ''' decimal value so Next Scan reuses it.
+    ''' </summary>
+    Private Sub OnContextMenuSearchValueClick(sender As Object, e As EventArgs)
+        Dim input As String = InputBox("Enter value to scan in live RAM:", "Search RAM Value", "0")
+        If String.IsNullOrEmpty(input) Then Exit Sub
+
+        Dim searchValue As UInteger? = ParseScanValue(input)
+        If searchValue Is Nothing Then Exit Sub
+        Dim searchUInt As UInteger = searchValue.Value
 
         TextBoxSearchValue.Text = searchUInt.ToString()
 
@@ -1707,18 +1717,9 @@ Public Class Form1
         End If
 
         ' NORMAL MODE: Handle hexadecimal and decimal parsing seamlessly
-        Dim searchNum As Long = 0
-        If input.StartsWith("0x", StringComparison.OrdinalIgnoreCase) OrElse input.StartsWith("$") Then
-            Long.TryParse(input.Replace("0x", "").Replace("0X", "").Replace("$", ""), Globalization.NumberStyles.HexNumber, Nothing, searchNum)
-        Else
-            Long.TryParse(input, Globalization.NumberStyles.Integer, Nothing, searchNum)
-        End If
-
-        If searchNum < 0 OrElse searchNum > UInteger.MaxValue Then
-            MessageBox.Show("Please enter a value from 0 to 4294967295.", "Invalid Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Exit Sub
-        End If
-        Dim searchUInt As UInteger = CUInt(searchNum)
+        Dim searchValue As UInteger? = ParseScanValue(input)
+        If searchValue Is Nothing Then Exit Sub
+        Dim searchUInt As UInteger = searchValue.Value
 
         ' Force text box to display the decimal representation
         TextBoxSearchValue.Text = searchUInt.ToString()
@@ -1750,18 +1751,9 @@ Public Class Form1
         If String.IsNullOrWhiteSpace(input) Then Exit Sub
 
         Dim size As Integer = GetSelectedDataSize()
-        Dim searchNum As Long = 0
-        If input.StartsWith("0x", StringComparison.OrdinalIgnoreCase) OrElse input.StartsWith("$") Then
-            Long.TryParse(input.Replace("0x", "").Replace("0X", "").Replace("$", ""), Globalization.NumberStyles.HexNumber, Nothing, searchNum)
-        Else
-            Long.TryParse(input, Globalization.NumberStyles.Integer, Nothing, searchNum)
-        End If
-
-        If searchNum < 0 OrElse searchNum > UInteger.MaxValue Then
-            MessageBox.Show("Please enter a value from 0 to 4294967295.", "Invalid Value", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            Exit Sub
-        End If
-        Dim searchUInt As UInteger = CUInt(searchNum)
+        Dim searchValue As UInteger? = ParseScanValue(input)
+        If searchValue Is Nothing Then Exit Sub
+        Dim searchUInt As UInteger = searchValue.Value
         Dim count As Integer = searcher.NextScanExact(searchUInt, size)
         UpdateSearchResultsList()
         LabelSearchCount.Text = $"Filtered (Exact): {count} addresses"
