@@ -384,10 +384,7 @@ Public Class Form1Tests
 
     <Fact>
     Public Sub LiveViewRepaintsWhatTheGameChangesInBlue()
-        w.Run(Sub()
-                  w.Form.RichTextBoxHex.Select(0, 0)
-                  w.Form.RichTextBoxHex.ScrollToCaret()
-              End Sub)
+        w.ScrollTo(0)
         w.Memory.WriteRAMByte(&H31, &H3C)
         Assert.True(w.WaitFor(Function() Cell(&H31) = "3C"))
         Assert.Equal(Color.Blue, CellColors(&H31)(0))
@@ -407,10 +404,7 @@ Public Class Form1Tests
         Dim saved As String = Path.Combine(Path.GetTempPath(), "psxfin-test-save.bin")
         File.Delete(saved)
         ' Rows out of view, whose bytes the game changed, are saved as RAM holds them now.
-        w.Run(Sub()
-                  w.Form.RichTextBoxHex.Select(0, 0)
-                  w.Form.RichTextBoxHex.ScrollToCaret()
-              End Sub)
+        w.ScrollTo(0)
         w.Memory.WriteRAMByte(&HB200, &H33)
         Thread.Sleep(1000)
         Assert.Equal("Save Complete", w.Answer(Sub() w.MenuItem("File", "Save RAM Dump").PerformClick(), ChooseFile(saved, "Save"), AttachedWindow.Ok).Last())
@@ -426,8 +420,7 @@ Public Class Form1Tests
         Assert.Equal(New Byte() {&H5A}, w.Ram(&HB000))
         Assert.Equal(New Byte() {0}, w.Ram(&HB200))
         ' The grid shows a loaded byte once its row is in view.
-        w.SelectCells(&HB000, 0)
-        w.Run(Sub() w.Form.RichTextBoxHex.ScrollToCaret())
+        w.ScrollTo(&HB000)
         Assert.True(w.WaitFor(Function() Cell(&HB000) = "5A"))
 
         File.WriteAllBytes(saved, New Byte(1023) {})

@@ -136,6 +136,16 @@ Public Class AttachedWindow
     End Sub
 
     ''' <summary>
+    ''' Puts the caret on a byte and scrolls its row into view, where the tick repaints changes.
+    ''' </summary>
+    Public Sub ScrollTo(offset As Integer)
+        Run(Sub()
+                Form.RichTextBoxHex.Select(CellStart(offset), 0)
+                Form.RichTextBoxHex.ScrollToCaret()
+            End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Starts the action on the UI thread and answers each modal dialog that opens, in turn, with
     ''' the next reply; one left over is closed. Gives the dialogs' captions in the order seen.
     ''' </summary>
